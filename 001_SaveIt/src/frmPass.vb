@@ -73,6 +73,11 @@ Public Class frmPass
     End Sub
 
 
+    Private Sub Form1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+        ' The dialog draws its own raised frame inside its border.
+        ControlPaint.DrawBorder3D(e.Graphics, Me.ClientRectangle, Border3DStyle.Raised)
+    End Sub
+
     Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
         MenuItem1.Checked = True
         MenuItem2.Checked = False

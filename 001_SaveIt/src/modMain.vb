@@ -44,6 +44,15 @@ Module modMain
     End Enum
 
 
+    Public Sub Main()
+        ResManager = New Resources.ResourceManager("SaveIt.Strings", GetType(modMain).Assembly)
+        StartForm = New frmStart
+        If MainB(StartForm) = False Then
+            Application.Run(StartForm)
+            Ende()
+        End If
+    End Sub
+
     Public Function MainB(ByVal Menu As frmStart) As Boolean
         Dim HelpStr As String
         Dim AutoStartSaveit As Boolean = True
