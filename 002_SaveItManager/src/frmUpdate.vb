@@ -5,6 +5,7 @@ Public Class frmUpdate
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim ProgramInfo As String
         Dim AdressServer As String = "http://www.updates.example/updown/program.txt"
+        If Environment.GetEnvironmentVariable("SAVEIT_UPDATE_SERVER") <> "" Then AdressServer = Environment.GetEnvironmentVariable("SAVEIT_UPDATE_SERVER")
         Try
             Label1.Text = modMain.GetRes("fU7")
             ' Work runs on the UI thread, so DoEvents lets the label repaint before the blocking

@@ -7,12 +7,17 @@ Module modMain
     'Ressource Manager
     Public ResManager As Resources.ResourceManager
 
+    Public Sub Main()
+        ResManager = New Resources.ResourceManager("SaveItManager.Strings", GetType(modMain).Assembly)
+        Application.Run(New frmUpdate)
+    End Sub
+
     Public Function GetStartPath() As String
         Dim Tmp As String
         Tmp = System.Windows.Forms.Application.StartupPath
         ' Ensures callers can append a file name directly.
-        If Tmp.Substring(Tmp.Length - 1) <> "\" Then
-            Tmp = Tmp & "\"
+        If Tmp.Substring(Tmp.Length - 1) <> IO.Path.DirectorySeparatorChar Then
+            Tmp = Tmp & IO.Path.DirectorySeparatorChar
         End If
         GetStartPath = Tmp
     End Function
