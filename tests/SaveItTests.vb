@@ -30,12 +30,11 @@ Public Class SaveItTests
         Return WaitWindow("Password")
     End Function
 
-    Private Function LogIn(ByVal Password As String) As String
+    Private Sub LogIn(ByVal Password As String)
         Dim Dialog As String = OpenCopy()
         Run("xdotool", "type " & Password)
         Click(Dialog, 30, 12)
-        Return AnswerMessage()
-    End Function
+    End Sub
 
     ''' <summary>The program ended and the original deleted the copy, as Ende has it do.</summary>
     Private Sub AssertEnded()
@@ -46,9 +45,7 @@ Public Class SaveItTests
     <Fact>
     Public Sub RightPasswordOpensTheStartWindowAndClosingDeletesTheCopy()
         EncryptExe("secret", Doc, Header, True)
-        OpenCopy()
-        Run("xdotool", "type secret")
-        Click(WaitWindow("Password"), 30, 12)
+        LogIn("secret")
         Assert.NotEqual("", WaitWindow("My file"))
         Assert.False(Program.HasExited)
         Run("wmctrl", "-c ""My file""")
@@ -58,13 +55,15 @@ Public Class SaveItTests
     <Fact>
     Public Sub WrongPasswordEndsWithAccessDenied()
         EncryptExe("secret", Doc, Header, True)
-        Assert.Contains("Access denied.", LogIn("wrong"))
+        LogIn("wrong")
+        Assert.Contains("Access denied.", AnswerMessage())
         AssertEnded()
     End Sub
 
     <Fact>
     Public Sub FileWithoutDataEndsWithNoProtectedData()
-        Assert.Contains("This file holds no protected data.", LogIn("secret"))
+        LogIn("secret")
+        Assert.Contains("This file holds no protected data.", AnswerMessage())
         AssertEnded()
     End Sub
 
@@ -77,11 +76,11 @@ Public Class SaveItTests
         ' Root counts as administrator under Mono.
         If Machines = "" Then Machines = "Machines=" & Environment.MachineName.ToLower
         EncryptExe("secret", Doc, "My file" & vbCrLf & Users & vbCrLf & Machines & vbCrLf, True)
+        LogIn("secret")
         If Denied Then
-            Assert.Contains("Access denied.", LogIn("secret"))
+            Assert.Contains("Access denied.", AnswerMessage())
             AssertEnded()
         Else
-            Assert.Equal("", LogIn("secret"))
             Assert.NotEqual("", WaitWindow("My file"))
         End If
     End Sub
@@ -110,6 +109,104 @@ Public Class SaveItTests
         Click(Dialog, 86, 12)
         AssertEnded()
         Assert.Equal("", Run("xdotool", "search --name ""^(My file|SaveIt)$"""))
+    End Sub
+
+    Private Shared Function RunOnce(ByVal Home As String) As String
+        Dim Values As String = Path.Combine(Home, ".mono/registry/CurrentUser/software/microsoft/windows/currentversion/runonce/values.xml")
+        Return If(File.Exists(Values), File.ReadAllText(Values), "")
+    End Function
+
+    <Fact>
+    Public Sub StartingTheFileCopiesItAndClosingDeletesTheCopy()
+        EncryptExe("secret", Doc, Header, True)
+        Dim Start As New ProcessStartInfo("mono", "doc.exe") With {.UseShellExecute = False, .WorkingDirectory = Folder}
+        Assert.True(Process.Start(Start).WaitForExit(15000))
+        Assert.False(File.Exists(Copy))
+        Dim Made As String = Directory.GetFiles(Folder, "tmp-si-doc-*.exe").Single()
+        Assert.Contains(Made, RunOnce(Environment.GetEnvironmentVariable("HOME")))
+
+        Dim Dialog As String = WaitWindow("Password")
+        Run("xdotool", "type secret")
+        Click(Dialog, 30, 12)
+        Assert.NotEqual("", WaitWindow("My file"))
+        Run("wmctrl", "-c ""My file""")
+        Assert.True(WaitGone(Made))
+        Assert.DoesNotContain(Made, RunOnce(Environment.GetEnvironmentVariable("HOME")))
+    End Sub
+
+    <Fact>
+    Public Sub CleanUpDeletesTheCopy()
+        Program = Mono(Doc, "/SRUFILE:""" & Copy & """ /KILLCOMMAND:""""")
+        AssertEnded()
+    End Sub
+
+    <Fact>
+    Public Sub RecoverWritesTheCopyBackAndDeletesIt()
+        EncryptExe("secret", Copy, Header, True)
+        Dim Saved() As Byte = File.ReadAllBytes(Copy)
+        File.WriteAllText(Doc, "damaged")
+        Program = Mono(Copy, "/EXEFILE:""" & Doc & """ /SRUCOMMAND:"""" /SRURECOVER:""x""")
+        AssertEnded()
+        Assert.Equal(Saved, File.ReadAllBytes(Doc))
+    End Sub
+
+    <Fact>
+    Public Sub UnreadableCommandLineEndsWithMessage()
+        Program = Mono(Doc, "/SRUFILE:x")
+        Assert.Contains("The command line cannot be read.", AnswerMessage())
+        Assert.True(Program.WaitForExit(15000))
+    End Sub
+
+    ''' <summary>
+    ''' Starts doc.exe as the user nobody, whose Local Settings stubs/local-settings.sh sets; as root
+    ''' every folder is writable and no file read-only. Gives back nobody's home.
+    ''' </summary>
+    Private Function StartAsNobody(ByVal Answer As String) As String
+        Dim Home As String = Folder & "-home"
+        Directory.CreateDirectory(Home)
+        File.Copy(Environment.GetEnvironmentVariable("XAUTHORITY"), Path.Combine(Home, ".Xauthority"))
+        Run("chown", "-R nobody """ & Home & """")
+        Dim Env As String = "HOME='" & Home & "' XAUTHORITY='" & Home & "/.Xauthority' DISPLAY=" & Environment.GetEnvironmentVariable("DISPLAY")
+        Dim Script As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/local-settings.sh"))
+        Run("su", "nobody -s /bin/sh -c """ & Env & " sh '" & Script & "'""")
+        Program = Process.Start(New ProcessStartInfo("su", "nobody -s /bin/sh -c ""cd '" & Folder & "' && " & Env & " mono doc.exe""") With {.UseShellExecute = False})
+        If Answer <> "" Then
+            WaitWindow("SaveIt")
+            Run("xdotool", "key " & Answer)
+        End If
+        Assert.True(Program.WaitForExit(15000))
+        Return Home
+    End Function
+
+    <Fact>
+    Public Sub UnwritableFolderRunsACopyFromTheUsersTempFolder()
+        Dim Home As String = StartAsNobody("")
+        Dim Temp As String = Path.Combine(Home, "Local Settings", "temp")
+        Dim Saved As String = Directory.GetFiles(Temp, "si-doc-*.exe").Single()
+        Dim Made As String = Directory.GetFiles(Temp, "tmp-si-*.exe").Single()
+        Assert.Contains(Saved, RunOnce(Home))
+        Assert.Contains(Made, RunOnce(Home))
+        Assert.NotEqual("", WaitWindow("Password"))
+        Run("pkill", "-u nobody mono")
+        Directory.Delete(Home, True)
+    End Sub
+
+    <Theory>
+    <InlineData("Return", True, False)>
+    <InlineData("Tab Return", False, True)>
+    <InlineData("Escape", False, False)>
+    Public Sub WriteProtectedFileAsksFirst(ByVal Answer As String, ByVal Cleared As Boolean, ByVal CopyMode As Boolean)
+        File.Delete(Copy)
+        Run("chown", "-R nobody """ & Folder & """")
+        File.SetAttributes(Doc, FileAttributes.ReadOnly)
+        Dim Home As String = StartAsNobody(Answer)
+        Dim Temp As String = Path.Combine(Home, "Local Settings", "temp")
+        Assert.Equal(Cleared, Directory.GetFiles(Folder, "tmp-si-doc-*.exe").Length = 1)
+        Assert.Equal(Cleared, Run("stat", "-c %A """ & Doc & """").StartsWith("-rw"))
+        Assert.Equal(CopyMode, Directory.Exists(Temp) AndAlso Directory.GetFiles(Temp, "si-doc-*.exe").Length = 1)
+        Assert.Equal(Cleared Or CopyMode, WaitWindow("Password") <> "")
+        Run("pkill", "-u nobody mono")
+        Directory.Delete(Home, True)
     End Sub
 
     <Fact>

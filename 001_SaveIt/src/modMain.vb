@@ -196,7 +196,7 @@ Module modMain
 
                 ' A process name is the file name without its 4-character extension. For example
                 ' `C:\x\tmp-si-doc-123000.exe` gives `tmp-si-doc-123000`.
-                SRUProcessName = SRUPath.Substring(InStrRev(SRUPath, "\"))
+                SRUProcessName = SRUPath.Substring(InStrRev(SRUPath, IO.Path.DirectorySeparatorChar))
                 SRUProcessName = SRUProcessName.Substring(0, SRUProcessName.Length - 4)
 
                 ' Wait at most 10 seconds for the copy to exit. Deletion is still attempted after
@@ -235,7 +235,7 @@ Module modMain
             Case StartMode.SRUMode
                 Dim EXEName As String
                 Dim yt As Integer
-                EXEName = EXEPath.Substring(InStrRev(EXEPath, "\"))
+                EXEName = EXEPath.Substring(InStrRev(EXEPath, IO.Path.DirectorySeparatorChar))
                 EXEName = EXEName.Substring(0, EXEName.Length - 4)
                 Dim tttimeout As Date = TimeOfDay
                 ' The EXE file is read next, so its process must be gone first. After 10 seconds
@@ -325,11 +325,11 @@ Module modMain
                     TempPathString = Environment.CurrentDirectory
 
 
-                    If Not TempPathString.Substring(TempPathString.Length - 1) = "\" Then
-                        TempPathString = TempPathString & "\"
+                    If Not TempPathString.Substring(TempPathString.Length - 1) = IO.Path.DirectorySeparatorChar Then
+                        TempPathString = TempPathString & IO.Path.DirectorySeparatorChar
                     End If
 
-                    tmpStr = EXEPath.Substring(InStrRev(EXEPath, "\"))
+                    tmpStr = EXEPath.Substring(InStrRev(EXEPath, IO.Path.DirectorySeparatorChar))
                     tmpStr = tmpStr.Substring(0, tmpStr.Length - 4)
 
                     filefound = Dir(TempPathString & "tmp-si-" & tmpStr & "-*" & ".exe")
@@ -350,7 +350,7 @@ Module modMain
                 Catch
                 End Try
 
-                Dim spfad As String = EXEPath.Substring(0, InStrRev(EXEPath, "\"))
+                Dim spfad As String = EXEPath.Substring(0, InStrRev(EXEPath, IO.Path.DirectorySeparatorChar))
 
 
                 If InStr(spfad, ":") <= 0 Then
@@ -551,11 +551,11 @@ a:
                 ' Label 1 jumps here from both fallbacks, whatever Path now holds.
                 strLocalSettings = reg.GetValue("Local Settings", "")
 
-                If Not strLocalSettings.Substring(strLocalSettings.Length - 1) = "\" Then
-                    strLocalSettings = strLocalSettings & "\"
+                If Not strLocalSettings.Substring(strLocalSettings.Length - 1) = IO.Path.DirectorySeparatorChar Then
+                    strLocalSettings = strLocalSettings & IO.Path.DirectorySeparatorChar
                 End If
 
-                strLocalSettings = strLocalSettings & "temp\"
+                strLocalSettings = strLocalSettings & "temp" & IO.Path.DirectorySeparatorChar
 
             Catch
                 GetTempName = ""
@@ -564,8 +564,8 @@ a:
 
 
         End If
-        If Not strLocalSettings.Substring(strLocalSettings.Length - 1) = "\" Then
-            strLocalSettings = strLocalSettings & "\"
+        If Not strLocalSettings.Substring(strLocalSettings.Length - 1) = IO.Path.DirectorySeparatorChar Then
+            strLocalSettings = strLocalSettings & IO.Path.DirectorySeparatorChar
         End If
 
 
@@ -585,7 +585,7 @@ a:
             End Try
         End If
 
-        Common_System_Str_Name = EXEPath.Substring(InStrRev(EXEPath, "\"))
+        Common_System_Str_Name = EXEPath.Substring(InStrRev(EXEPath, IO.Path.DirectorySeparatorChar))
         Common_System_Str_Name = Common_System_Str_Name.Substring(0, Common_System_Str_Name.Length - 4)
 
         Try
@@ -774,8 +774,8 @@ a:
             If Internal_System_Int_Erg >= FileAttribute.Volume Then Internal_System_Int_Erg -= FileAttribute.Volume : Internal_System_Bol_Test = True
             If Not FastMode = True And Internal_System_Bol_Test = True Then
 
-                If Not Filename.Substring(Filename.Length - 1) = "\" Then
-                    Filename = Filename & "\"
+                If Not Filename.Substring(Filename.Length - 1) = IO.Path.DirectorySeparatorChar Then
+                    Filename = Filename & IO.Path.DirectorySeparatorChar
 
                 End If
                 Dim filetocreate As String
