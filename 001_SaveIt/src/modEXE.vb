@@ -47,6 +47,11 @@ Module modEXE
         Return BlockLength + Tail
     End Function
 
+    ''' <summary>The password check, then the AES key, derived from the password and salt.</summary>
+    Private Function DeriveKeys(ByVal Password As String, ByVal Salt() As Byte) As Byte()
+        Return New Rfc2898DeriveBytes(Password, Salt, 10000).GetBytes(CheckLength + 32)
+    End Function
+
     ''' <summary>
     ''' With Encrypt, appends Header encrypted with Password to EXEFile in place of any data it
     ''' holds. Without, reads the header back.
@@ -72,7 +77,7 @@ Module modEXE
                 Dim IV(IVLength - 1) As Byte
                 RandomNumberGenerator.Create().GetBytes(Salt)
                 RandomNumberGenerator.Create().GetBytes(IV)
-                Keys = New Rfc2898DeriveBytes(Password, Salt, 10000).GetBytes(CheckLength + 32)
+                Keys = DeriveKeys(Password, Salt)
                 Dim Plain() As Byte = Text.Encoding.UTF8.GetBytes(Header)
                 Dim Cipher() As Byte = AesAlg.CreateEncryptor(Keys.Skip(CheckLength).ToArray, IV).TransformFinalBlock(Plain, 0, Plain.Length)
 
@@ -82,18 +87,18 @@ Module modEXE
                     .Concat(BitConverter.GetBytes(Block.Length)).Concat(Text.Encoding.ASCII.GetBytes(Marker)).ToArray)
                 Result.Header = Header
             Else
-                If Length = 0 Then
-                    Result.ErrorCode = eeErrors.noDataAdded
+                If Length <= 0 Then
+                    Result.ErrorCode = If(Length = 0, eeErrors.noDataAdded, eeErrors.wrongHeader)
                     Return Result
                 End If
                 Dim Block() As Byte = Bytes.Skip(Bytes.Length - Length).Take(Length - Marker.Length - 4).ToArray
                 Dim Data() As Byte = Block.Take(Block.Length - HashLength).ToArray
-                If Length < 0 OrElse Not SHA256.Create().ComputeHash(Data).SequenceEqual(Block.Skip(Data.Length)) Then
+                If Not SHA256.Create().ComputeHash(Data).SequenceEqual(Block.Skip(Data.Length)) Then
                     Result.ErrorCode = eeErrors.wrongHeader
                     Return Result
                 End If
 
-                Keys = New Rfc2898DeriveBytes(Password, Data.Take(SaltLength).ToArray, 10000).GetBytes(CheckLength + 32)
+                Keys = DeriveKeys(Password, Data.Take(SaltLength).ToArray)
                 If Not Keys.Take(CheckLength).SequenceEqual(Data.Skip(SaltLength).Take(CheckLength)) Then
                     Result.ErrorCode = eeErrors.wrongPassword
                     Return Result
