@@ -119,9 +119,13 @@ Public Class SaveItTests
     <Fact>
     Public Sub StartingTheFileCopiesItAndClosingDeletesTheCopy()
         EncryptExe("secret", Doc, Header, True)
-        Dim Start As New ProcessStartInfo("mono", "doc.exe") With {.UseShellExecute = False, .WorkingDirectory = Folder}
+        ' Started from another folder: only the leftover copies beside doc.exe are deleted.
+        Dim Other As String = Path.Combine(Folder, "de-DE", "tmp-si-doc-000002.exe")
+        File.WriteAllText(Other, "")
+        Dim Start As New ProcessStartInfo("mono", """" & Doc & """") With {.UseShellExecute = False, .WorkingDirectory = Path.GetDirectoryName(Other)}
         Assert.True(Process.Start(Start).WaitForExit(15000))
         Assert.False(File.Exists(Copy))
+        Assert.True(File.Exists(Other))
         Dim Made As String = Directory.GetFiles(Folder, "tmp-si-doc-*.exe").Single()
         Assert.Contains(Made, RunOnce(Environment.GetEnvironmentVariable("HOME")))
 
@@ -159,21 +163,23 @@ Public Class SaveItTests
 
     ''' <summary>
     ''' Starts doc.exe as the user nobody, whose Local Settings stubs/local-settings.sh sets; as root
-    ''' every folder is writable and no file read-only. Gives back nobody's home.
+    ''' every folder is writable and no file read-only. Gives back nobody's home. With a Message,
+    ''' Local Settings stays unset and the message box after the answer must say it.
     ''' </summary>
-    Private Function StartAsNobody(ByVal Answer As String) As String
+    Private Function StartAsNobody(ByVal Answer As String, Optional ByVal Message As String = "") As String
         Dim Home As String = Folder & "-home"
         Directory.CreateDirectory(Home)
         File.Copy(Environment.GetEnvironmentVariable("XAUTHORITY"), Path.Combine(Home, ".Xauthority"))
         Run("chown", "-R nobody """ & Home & """")
         Dim Env As String = "HOME='" & Home & "' XAUTHORITY='" & Home & "/.Xauthority' DISPLAY=" & Environment.GetEnvironmentVariable("DISPLAY")
         Dim Script As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/local-settings.sh"))
-        Run("su", "nobody -s /bin/sh -c """ & Env & " sh '" & Script & "'""")
+        If Message = "" Then Run("su", "nobody -s /bin/sh -c """ & Env & " sh '" & Script & "'""")
         Program = Process.Start(New ProcessStartInfo("su", "nobody -s /bin/sh -c ""cd '" & Folder & "' && " & Env & " mono doc.exe""") With {.UseShellExecute = False})
         If Answer <> "" Then
             WaitWindow("SaveIt")
             Run("xdotool", "key " & Answer)
         End If
+        If Message <> "" Then Assert.Contains(Message, AnswerMessage())
         Assert.True(Program.WaitForExit(15000))
         Return Home
     End Function
@@ -192,14 +198,15 @@ Public Class SaveItTests
     End Sub
 
     <Theory>
-    <InlineData("Return", True, False)>
-    <InlineData("Tab Return", False, True)>
-    <InlineData("Escape", False, False)>
-    Public Sub WriteProtectedFileAsksFirst(ByVal Answer As String, ByVal Cleared As Boolean, ByVal CopyMode As Boolean)
+    <InlineData("Return", True, False, "")>
+    <InlineData("Tab Return", False, True, "")>
+    <InlineData("Escape", False, False, "")>
+    <InlineData("Tab Return", False, False, "No temporary copy can be made in this folder or in your temp folder.")>
+    Public Sub WriteProtectedFileAsksFirst(ByVal Answer As String, ByVal Cleared As Boolean, ByVal CopyMode As Boolean, ByVal Message As String)
         File.Delete(Copy)
         Run("chown", "-R nobody """ & Folder & """")
         File.SetAttributes(Doc, FileAttributes.ReadOnly)
-        Dim Home As String = StartAsNobody(Answer)
+        Dim Home As String = StartAsNobody(Answer, Message)
         Dim Temp As String = Path.Combine(Home, "Local Settings", "temp")
         Assert.Equal(Cleared, Directory.GetFiles(Folder, "tmp-si-doc-*.exe").Length = 1)
         Assert.Equal(Cleared, Run("stat", "-c %A """ & Doc & """").StartsWith("-rw"))

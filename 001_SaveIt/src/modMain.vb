@@ -322,7 +322,7 @@ Module modMain
                 Dim i As MsgBoxResult
 
                 Try
-                    TempPathString = Environment.CurrentDirectory
+                    TempPathString = Application.StartupPath
 
 
                     If Not TempPathString.Substring(TempPathString.Length - 1) = IO.Path.DirectorySeparatorChar Then
@@ -401,6 +401,10 @@ createSavedocs:
                     ' startup.
                     userpath = GetTempName("exe", TmpPath.UserTmpPath, False)
 
+                    If userpath = "" Then
+                        MsgBox(modMain.GetRes("mM1"))
+                        End
+                    End If
 
                     FileCopy(EXEPath, userpath)
                     Application.DoEvents()
@@ -411,11 +415,6 @@ createSavedocs:
 
                     SRUPath = GetTempName("exe", TmpPath.UserTmpPath, True)
 
-                    ' Neither copy is otherwise removed, so both are registered for deletion at
-                    ' the next logon.
-                    CreateAutostart(modMain.GetRes("mM12"), "cmd /c del """ & EXEPath & """", EXEPath)
-                    CreateAutostart(modMain.GetRes("mM13"), "cmd /c del """ & SRUPath & """", SRUPath)
-
                     If SRUPath = "" Then
                         MsgBox(modMain.GetRes("mM1"))
                         Try
@@ -425,6 +424,11 @@ createSavedocs:
 
                         End
                     End If
+
+                    ' Neither copy is otherwise removed, so both are registered for deletion at
+                    ' the next logon.
+                    CreateAutostart(modMain.GetRes("mM12"), "cmd /c del """ & EXEPath & """", EXEPath)
+                    CreateAutostart(modMain.GetRes("mM13"), "cmd /c del """ & SRUPath & """", SRUPath)
 
                 End If
 
@@ -833,7 +837,7 @@ a:
         If TryForAll Then
 
             Try
-                Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\RunOnce")
+                Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\RunOnce").Close()
 
                 ' If the machine-wide key cannot be opened for writing, the per-user key is used
                 ' instead.
@@ -848,7 +852,7 @@ a:
 
         Else
 normal:
-            Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\RunOnce")
+            Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\RunOnce").Close()
 
             reg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\RunOnce", True)
 
@@ -877,6 +881,7 @@ normal:
             reg.SetValue(Title, Command)
 
         End If
+        reg.Close()
 
 
     End Sub
