@@ -55,7 +55,7 @@ Public Class ManagerTests
     <Theory>
     <InlineData("5", "5", "The program is up to date.")>
     <InlineData("7", "5", "The server holds an older version than this one.")>
-    <InlineData("5", "", "No update information.")>
+    <InlineData("5", "", "The update server does not answer: Error: ConnectFailure (Connection refused)")>
     Public Sub SavedVersionDecidesTheAnswer(ByVal Saved As String, ByVal Version As String, ByVal Answer As String)
         Assert.Equal(Answer, Check(Saved, Version))
         Assert.Equal(Saved & vbCrLf, Text.Encoding.Unicode.GetString(File.ReadAllBytes(Sid)))

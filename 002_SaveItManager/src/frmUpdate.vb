@@ -7,22 +7,25 @@ Public Class frmUpdate
         Dim AdressServer As String = "http://www.updates.example/updown/program.txt"
         If Environment.GetEnvironmentVariable("SAVEIT_UPDATE_SERVER") <> "" Then AdressServer = Environment.GetEnvironmentVariable("SAVEIT_UPDATE_SERVER")
         Try
-            Label1.Text = modMain.GetRes("fU7")
+            Label1.Text = modMain.GetRes("fU1")
             ' Work runs on the UI thread, so DoEvents lets the label repaint before the blocking
             ' download.
             Application.DoEvents()
             Dim stream As FileStream
             Dim DateiID, ProgramVersion As Integer
             Try
-                Dim objWebClient As New System.Net.WebClient
-                Dim readStream As Stream = objWebClient.OpenRead(AdressServer)
-                Dim sr As StreamReader = New StreamReader(readStream, System.Text.Encoding.Default)
-                Dim reply As String = sr.ReadToEnd
-                ProgramInfo = reply
-                readStream.Close()
+                Using objWebClient As New System.Net.WebClient
+                    Using readStream As Stream = objWebClient.OpenRead(AdressServer)
+                        Dim sr As StreamReader = New StreamReader(readStream, System.Text.Encoding.Default)
+                        Dim reply As String = sr.ReadToEnd
+                        ProgramInfo = reply
+                        readStream.Close()
+                    End Using
+                End Using
             Catch ex As Exception
                 Label1.Text = modMain.GetRes("fU2") & ex.Message
                 Application.DoEvents()
+                Exit Sub
             End Try
             Label1.Text = modMain.GetRes("fU3")
             Application.DoEvents()
@@ -31,7 +34,7 @@ Public Class frmUpdate
             ' reply with no vbCrLf or a non-numeric first line throws into the outer Catch.
             ProgramVersion = ProgramInfo.Substring(0, InStr(ProgramInfo, vbCrLf) - 1)
             If File.Exists(GetStartPath() & "program.sid") = False Then
-                stream = New FileStream(GetStartPath() & "program.txt", FileMode.OpenOrCreate)
+                stream = New FileStream(GetStartPath() & "program.sid", FileMode.OpenOrCreate)
                 stream.Close()
                 ' With no saved version, any positive server version counts as newer.
                 DateiID = 0

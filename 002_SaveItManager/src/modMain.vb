@@ -45,8 +45,10 @@ Module modMain
             strExtension = Filename.Substring(InStrRev(Filename, "."))
             Dim regkey As RegistryKey = Registry.ClassesRoot.OpenSubKey("." & strExtension)
             strFiletype = CType(regkey.GetValue("", ""), String)
+            regkey.Close()
             regkey = Registry.ClassesRoot.OpenSubKey(strFiletype & "\shell\open\command")
             GetLinkedApplication = CType(regkey.GetValue("", ""), String)
+            regkey.Close()
             ' InStrRev is 1-based, so adding 3 keeps through "exe". For "app.exe %1", 4 + 3 = 7
             ' gives "app.exe". ToUpper makes the match case-insensitive.
             GetLinkedApplication = GetLinkedApplication.Substring(0, InStrRev(GetLinkedApplication.ToUpper, ".exe".ToUpper) + 3)
