@@ -488,7 +488,6 @@ createSavedocs:
     ''' and both files exist, the original EXE is relaunched to delete this temporary copy.
     ''' </summary>
     Public Sub Ende(Optional ByVal SRUStarten As Boolean = True, Optional ByVal ShowMSG As Boolean = True)
-        Dim Internal_System_Bol_True As Boolean = True
         If SRUStarten = False Then
             If ShowMSG Then
                 MsgBox(modMain.GetRes("mM18") & SRUPath, MsgBoxStyle.Information)
@@ -539,9 +538,7 @@ a:
 
         Dim reg As Microsoft.Win32.RegistryKey
 
-        Dim Common_System_Str_Name As String
-
-        Dim Internal_System_Bol_True As Boolean = True
+        Dim EXEName As String
 
         reg = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Explorer\Shell Folders")
 
@@ -589,8 +586,8 @@ a:
             End Try
         End If
 
-        Common_System_Str_Name = EXEPath.Substring(InStrRev(EXEPath, IO.Path.DirectorySeparatorChar))
-        Common_System_Str_Name = Common_System_Str_Name.Substring(0, Common_System_Str_Name.Length - 4)
+        EXEName = EXEPath.Substring(InStrRev(EXEPath, IO.Path.DirectorySeparatorChar))
+        EXEName = EXEName.Substring(0, EXEName.Length - 4)
 
         Try
             Dim i As Integer
@@ -601,10 +598,10 @@ a:
             For i = 0 To 1000
                 Randomize()
                 If TempFileName = True Then
-                    GetTempName = strLocalSettings & "tmp-si-" & Common_System_Str_Name & "-" & Format(Rnd() * 999999, "000000") & "." & Extension
+                    GetTempName = strLocalSettings & "tmp-si-" & EXEName & "-" & Format(Rnd() * 999999, "000000") & "." & Extension
 
                 Else
-                    GetTempName = strLocalSettings & "si-" & Common_System_Str_Name & "-" & Format(Rnd() * 999999, "000000") & "." & Extension
+                    GetTempName = strLocalSettings & "si-" & EXEName & "-" & Format(Rnd() * 999999, "000000") & "." & Extension
 
 
                 End If
@@ -664,9 +661,7 @@ a:
 
         Dim MSG As String = modMain.GetRes("mM10")
 
-        Dim Internal_System_Int_I As Integer
-        Dim Internal_System_Str_String As String
-        Dim Internal_System_Bol_True As Boolean = True
+        Dim i As Integer
 
 
         If Not SessionMachines = "" Then
@@ -716,14 +711,12 @@ a:
             End If
 
 
-            Internal_System_Str_String = SessionUsers
-
-            Users = Internal_System_Str_String.Split(CChar(","))
+            Users = SessionUsers.Split(CChar(","))
 
             ' Entries are compared exactly, without trimming, so a space after a comma becomes
             ' part of the name.
-            For Internal_System_Int_I = 0 To Users.GetUpperBound(0)
-                If Users(Internal_System_Int_I) = "ADMIN" Or Users(Internal_System_Int_I) = "NOADMIN" Then
+            For i = 0 To Users.GetUpperBound(0)
+                If Users(i) = "ADMIN" Or Users(i) = "NOADMIN" Then
                     Continue For
 
 
@@ -731,7 +724,7 @@ a:
                 '' Jetzt wird überprüft, ob es der richtige User ist #############
 
                 CorrectUser = True
-                If Users(Internal_System_Int_I) = System.Environment.UserName.ToLower Then
+                If Users(i) = System.Environment.UserName.ToLower Then
                     CorrectUser = False
                     Exit For
                 End If
@@ -761,22 +754,21 @@ a:
     ''' reads the ReadOnly bit. Any error returns False.
     ''' </summary>
     Public Function IsReadOnly(ByVal Filename As String, Optional ByVal FastMode As Boolean = False) As Boolean
-        Dim Internal_System_Int_Erg As Integer
-        Dim Internal_System_Bol_Test As Boolean
-        Dim Internal_System_Bol_True As Boolean = True
+        Dim Attributes As Integer
+        Dim IsFolder As Boolean
 
         Try
 
-            Internal_System_Int_Erg = GetAttr(Filename)
+            Attributes = GetAttr(Filename)
 
             ' Attribute bits are removed from the largest down (32, 16, 8, 4, 2). For 17
             ' (Directory plus ReadOnly) this leaves 1 and takes the directory probe.
-            If Internal_System_Int_Erg >= FileAttribute.Archive Then Internal_System_Int_Erg -= FileAttribute.Archive
+            If Attributes >= FileAttribute.Archive Then Attributes -= FileAttribute.Archive
 
-            If Internal_System_Int_Erg >= FileAttribute.Directory Then Internal_System_Int_Erg -= FileAttribute.Directory : Internal_System_Bol_Test = True
+            If Attributes >= FileAttribute.Directory Then Attributes -= FileAttribute.Directory : IsFolder = True
 
-            If Internal_System_Int_Erg >= FileAttribute.Volume Then Internal_System_Int_Erg -= FileAttribute.Volume : Internal_System_Bol_Test = True
-            If Not FastMode = True And Internal_System_Bol_Test = True Then
+            If Attributes >= FileAttribute.Volume Then Attributes -= FileAttribute.Volume : IsFolder = True
+            If Not FastMode = True And IsFolder = True Then
 
                 If Not Filename.Substring(Filename.Length - 1) = IO.Path.DirectorySeparatorChar Then
                     Filename = Filename & IO.Path.DirectorySeparatorChar
@@ -809,11 +801,11 @@ a:
                 IsReadOnly = False
             Else
 
-                If Internal_System_Int_Erg >= FileAttribute.System Then Internal_System_Int_Erg -= FileAttribute.System
+                If Attributes >= FileAttribute.System Then Attributes -= FileAttribute.System
 
-                If Internal_System_Int_Erg >= FileAttribute.Hidden Then Internal_System_Int_Erg -= FileAttribute.Hidden
+                If Attributes >= FileAttribute.Hidden Then Attributes -= FileAttribute.Hidden
 
-                If Internal_System_Int_Erg >= FileAttribute.ReadOnly Then IsReadOnly = True
+                If Attributes >= FileAttribute.ReadOnly Then IsReadOnly = True
 
             End If
 
