@@ -14,14 +14,12 @@ Public Class frmPass
 
         'Fügen Sie Initialisierungen nach dem InitializeComponent()-Aufruf hinzu
 
-        AddHandler MyBase.Paint, AddressOf Form1_Paint
+        AddHandler MyBase.Paint, AddressOf frmPass_Paint
     End Sub
 
 #End Region
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim R As New System.Resources.ResourceManager(GetType(frmPass))
-
+    Private Sub frmPass_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         TextBox1.PasswordChar = "٠"
         TextBox1.Focus()
 
@@ -73,7 +71,7 @@ Public Class frmPass
     End Sub
 
 
-    Private Sub Form1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub frmPass_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
         ' The dialog draws its own raised frame inside its border.
         ControlPaint.DrawBorder3D(e.Graphics, Me.ClientRectangle, Border3DStyle.Raised)
     End Sub

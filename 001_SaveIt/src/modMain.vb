@@ -55,8 +55,7 @@ Module modMain
 
     Public Function MainB(ByVal Menu As frmStart) As Boolean
         Dim HelpStr As String
-        Dim AutoStartSaveit As Boolean = True
-        Dim tties As Integer
+        Dim Tries As Integer
         modEXE.Init()
 
         HelpStr = Command()
@@ -68,7 +67,7 @@ Module modMain
             If InStr(HelpStr, "/SRUFILE:") Then
                 Mode = StartMode.KILLSRUMode
                 '' Kommandozeilen-Argument erstellen
-                Dim StringSRUStart, StringKILLCOMMAND, StringSRUUrl As String
+                Dim StringSRUStart, StringKILLCOMMAND As String
 
                 ' InStr is 1-based, so the position of the closing quote is also the length up to
                 ' and including it. For `/SRUFILE:"C:\a.exe" /KILLCOMMAND:""` the closing quote is
@@ -260,10 +259,10 @@ Module modMain
                     Application.DoEvents()
                     Data = EncryptExe(PW, EXEPath, Nothing, False)
 
-                    If Data.ErrorCode = 0 Then Exit For
+                    If Data.ErrorCode = modEXE.eeErrors.noError Then Exit For
                 Next
 
-                If Not Data.ErrorCode = 0 Then
+                If Not Data.ErrorCode = modEXE.eeErrors.noError Then
                     Select Case Data.ErrorCode
                         Case modEXE.eeErrors.cannotReadExe
                             MsgBox(modMain.GetRes("mM6a") & EXEPath & modMain.GetRes("mM6b"), MsgBoxStyle.Critical)
@@ -290,7 +289,7 @@ Module modMain
                             ' ends the process, so nothing after it runs.
                             If PW = "" Then Ende(True) : Exit Function
 
-                            If tties = 2 Then Ende(True)
+                            If Tries = 2 Then Ende(True)
 
                             MsgBox(modMain.GetRes("mM10"), MsgBoxStyle.Critical)
 
@@ -432,11 +431,6 @@ createSavedocs:
 
                 End If
 
-                Dim Dateiname As String = Application.ExecutablePath.Substring(Application.StartupPath.Length)
-                Dateiname = Dateiname.Replace("\", "")
-                Dateiname = Dateiname.ToLower
-                Dateiname = Dateiname.Replace(".exe", "")
-
                 Try
                     Dim ByteArray(0 To modEXE.SRULength - 2) As Byte
 
@@ -507,7 +501,7 @@ createSavedocs:
 
         Try
             If Not IO.File.Exists(SRUPath) Or Not IO.File.Exists(EXEPath) Then
-                GoTo a
+                GoTo Finish
             End If
 
             Dim startEXE As New Process
@@ -521,7 +515,7 @@ createSavedocs:
 
             End If
         End Try
-a:
+Finish:
         End
 
     End Sub
@@ -547,9 +541,9 @@ a:
             Dim di As New IO.DirectoryInfo(strLocalSettings)
 
         Else
-1:
+UserTemp:
             Try
-                ' Label 1 jumps here from both fallbacks, whatever Path now holds.
+                ' Both fallbacks jump here, whatever Path now holds.
                 strLocalSettings = reg.GetValue("Local Settings", "")
 
                 If Not strLocalSettings.Substring(strLocalSettings.Length - 1) = IO.Path.DirectorySeparatorChar Then
@@ -577,7 +571,7 @@ a:
                 ' Once Path is SameFolder, a second failure here returns "" instead of retrying.
                 If Path = TmpPath.Automatic Then
                     Path = TmpPath.SameFolder
-                    GoTo 1
+                    GoTo UserTemp
                 Else
                     GetTempName = ""
                     Exit Function
@@ -618,7 +612,7 @@ a:
                     Catch ex As Exception
                         If Path = TmpPath.Automatic Then
                             Path = TmpPath.UserTmpPath
-                            GoTo 1
+                            GoTo UserTemp
                         End If
                         GetTempName = ""
                         Exit Function
@@ -646,8 +640,8 @@ a:
     End Function
 
     Public Function IsAdmin() As Boolean
-        Dim Pricipal As New Security.Principal.WindowsPrincipal(Security.Principal.WindowsIdentity.GetCurrent)
-        IsAdmin = Pricipal.IsInRole(Security.Principal.WindowsBuiltInRole.Administrator)
+        Dim Principal As New Security.Principal.WindowsPrincipal(Security.Principal.WindowsIdentity.GetCurrent)
+        IsAdmin = Principal.IsInRole(Security.Principal.WindowsBuiltInRole.Administrator)
 
     End Function
 
