@@ -4,21 +4,20 @@ Public Class frmUpdate
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim ProgramInfo As String
-        Dim AdressServer As String = "http://www.updates.example/updown/program.txt"
-        If Environment.GetEnvironmentVariable("SAVEIT_UPDATE_SERVER") <> "" Then AdressServer = Environment.GetEnvironmentVariable("SAVEIT_UPDATE_SERVER")
+        Dim AddressServer As String = "http://www.updates.example/updown/program.txt"
+        If Environment.GetEnvironmentVariable("SAVEIT_UPDATE_SERVER") <> "" Then AddressServer = Environment.GetEnvironmentVariable("SAVEIT_UPDATE_SERVER")
         Try
             Label1.Text = modMain.GetRes("fU1")
             ' Work runs on the UI thread, so DoEvents lets the label repaint before the blocking
             ' download.
             Application.DoEvents()
             Dim stream As FileStream
-            Dim DateiID, ProgramVersion As Integer
+            Dim SavedVersion, ProgramVersion As Integer
             Try
                 Using objWebClient As New System.Net.WebClient
-                    Using readStream As Stream = objWebClient.OpenRead(AdressServer)
+                    Using readStream As Stream = objWebClient.OpenRead(AddressServer)
                         Dim sr As StreamReader = New StreamReader(readStream, System.Text.Encoding.Default)
-                        Dim reply As String = sr.ReadToEnd
-                        ProgramInfo = reply
+                        ProgramInfo = sr.ReadToEnd
                         readStream.Close()
                     End Using
                 End Using
@@ -37,7 +36,7 @@ Public Class frmUpdate
                 stream = New FileStream(GetStartPath() & "program.sid", FileMode.OpenOrCreate)
                 stream.Close()
                 ' With no saved version, any positive server version counts as newer.
-                DateiID = 0
+                SavedVersion = 0
             Else
                 ' 20 bytes decode as 10 UTF-16 characters, so the saved version plus vbCrLf must
                 ' fit in 10 characters.
@@ -45,19 +44,19 @@ Public Class frmUpdate
                 stream = New FileStream(GetStartPath() & "program.sid", FileMode.Open)
                 stream.Read(readBuffer, 0, 20)
                 stream.Close()
-                Dim ConvName As String
+                Dim SavedInfo As String
                 Dim encoding As New System.Text.UnicodeEncoding()
-                ConvName = encoding.GetString(readBuffer)
+                SavedInfo = encoding.GetString(readBuffer)
                 Try
-                    DateiID = ConvName.Substring(0, InStr(ConvName, vbCrLf) - 1)
+                    SavedVersion = SavedInfo.Substring(0, InStr(SavedInfo, vbCrLf) - 1)
                 Catch
-                    DateiID = ConvName.Substring(1, InStr(ConvName, vbCrLf) - 1)
+                    SavedVersion = SavedInfo.Substring(1, InStr(SavedInfo, vbCrLf) - 1)
                 End Try
             End If
-            If DateiID = ProgramVersion Then
+            If SavedVersion = ProgramVersion Then
                 Label1.Text = modMain.GetRes("fU4")
                 Application.DoEvents()
-            ElseIf DateiID < ProgramVersion Then
+            ElseIf SavedVersion < ProgramVersion Then
                 Label1.Text = modMain.GetRes("fU5")
                 Application.DoEvents()
                 Dim encoding As New System.Text.UnicodeEncoding()

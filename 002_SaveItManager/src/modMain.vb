@@ -44,10 +44,10 @@ Module modMain
             ' For "a.txt" InStrRev returns 2, and Substring(2) gives "txt" without the dot.
             strExtension = Filename.Substring(InStrRev(Filename, "."))
             Dim regkey As RegistryKey = Registry.ClassesRoot.OpenSubKey("." & strExtension)
-            strFiletype = CType(regkey.GetValue("", ""), String)
+            strFiletype = regkey.GetValue("", "")
             regkey.Close()
             regkey = Registry.ClassesRoot.OpenSubKey(strFiletype & "\shell\open\command")
-            GetLinkedApplication = CType(regkey.GetValue("", ""), String)
+            GetLinkedApplication = regkey.GetValue("", "")
             regkey.Close()
             ' InStrRev is 1-based, so adding 3 keeps through "exe". For "app.exe %1", 4 + 3 = 7
             ' gives "app.exe". ToUpper makes the match case-insensitive.
